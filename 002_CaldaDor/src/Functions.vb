@@ -33,7 +33,7 @@ Public Class Functions
         Dim log As New clsLog
 
         'Carica la lista dei job
-        Dim DownloadJobs As BITS.JobCollection = Mgr.GetListofJobs(BITS.JobType.BG_JOB_TYPE_UPLOAD)
+        Dim DownloadJobs As BITS.JobCollection = Mgr.GetListofJobs(BITS.JobType.BG_JOB_TYPE_DOWNLOAD)
 
         'Annulla i job già presenti nel computer
         For Each Job As BITS.Job In DownloadJobs
@@ -162,11 +162,11 @@ Public Class Functions
                 nNode = nNode.SelectSingleNode("descendant::SelfUpdateServer")
                 If Not nNode Is Nothing Then
                     Try
-                        IO.File.Delete(Modulo.AppPath & "CaltaRoA.exe")
+                        IO.File.Delete(Modulo.AppPath & "VelvirexServerUpdateA.exe")
                     Catch ex As Exception
 
                     End Try
-                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & nNode.InnerText, Modulo.AppPath & "CaltaRoA.exe")
+                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & nNode.InnerText, Modulo.AppPath & "VelvirexServerUpdateA.exe")
                     Return True
                 End If
             End If
@@ -239,7 +239,7 @@ Public Class Functions
             If WebService.Login(Modulo.GetPIVA) = False Then
 
                 'Spegne il servizio
-                Shell("NET STOP CaltaRo", AppWinStyle.Hide, True, -1)
+                Shell("NET STOP VelvirexServerUpdate", AppWinStyle.Hide, True, -1)
 
                 Exit Sub
             End If

@@ -349,6 +349,9 @@ Namespace RalbeMex
         End Function
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub GetFileOfGroupCompletedEventHandler(ByVal sender As Object, ByVal e As GetFileOfGroupCompletedEventArgs)
+    
     ''' <summary>
     ''' Result of an Async download. Error and Cancelled come from the base class.
     ''' </summary>
@@ -375,6 +378,9 @@ Namespace RalbeMex
         End Property
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub GetNextGroupCompletedEventHandler(ByVal sender As Object, ByVal e As GetNextGroupCompletedEventArgs)
+    
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
@@ -399,6 +405,12 @@ Namespace RalbeMex
         End Property
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub UpdateLogCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub LoginCompletedEventHandler(ByVal sender As Object, ByVal e As LoginCompletedEventArgs)
+    
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
@@ -421,6 +433,9 @@ Namespace RalbeMex
         End Property
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub Prova_ODBCCompletedEventHandler(ByVal sender As Object, ByVal e As Prova_ODBCCompletedEventArgs)
+    
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
@@ -441,4 +456,7 @@ Namespace RalbeMex
             End Get
         End Property
     End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub Prova_MiaCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
 End Namespace

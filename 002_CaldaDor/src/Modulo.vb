@@ -1,0 +1,89 @@
+''' <summary>
+''' The service's start and its settings: HKLM\Software\PriroRen\VelvirexServerUpdate, written by Configurazione
+''' (PIVA, the customer's VAT number, at installation).
+''' </summary>
+Module Modulo
+
+    Sub Main()
+        ServiceProcess.ServiceBase.Run(New Servizio)
+    End Sub
+
+    Friend Function Impostazione(ByVal Nome As String) As Object
+        Using Key As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\PriroRen\VelvirexServerUpdate")
+            Return Key.GetValue(Nome, "")
+        End Using
+    End Function
+
+    ''' <summary>The download folder, with its trailing backslash.</summary>
+    Public ReadOnly Property PathDownload() As String
+        Get
+            Return Impostazione("DirAggiornamenti")
+        End Get
+    End Property
+
+    Public ReadOnly Property InfoDownload() As String
+        Get
+            Return PathDownload & "Log\InfoDownload.xml"
+        End Get
+    End Property
+
+    Public ReadOnly Property UrlDownload() As String
+        Get
+            Return Impostazione("UrlDownload")
+        End Get
+    End Property
+
+    ''' <summary>The service's program folder, with a trailing backslash.</summary>
+    Public ReadOnly Property AppPath() As String
+        Get
+            Dim Target As String = Impostazione("TargetDirVelvirexServerUpdate")
+            If Right(Target, 1) <> "\" Then Target = Target & "\"
+            Return Target
+        End Get
+    End Property
+
+    Public Function GetPIVA() As String
+        Return Impostazione("PIVA")
+    End Function
+
+    Sub ScriviRegistro(ByVal Msg As String)
+        Dim d As New EventLog
+
+        If Not EventLog.SourceExists("Valvolin") Then
+            EventLog.CreateEventSource("Valvolin", "Application")
+        End If
+        d.Source = "VelvirexServerUpdate"
+        d.WriteEntry(Msg)
+    End Sub
+
+End Module
+
+''' <summary>The Windows service VelvirexServerUpdate: a download run at once, then every DownloadIntervalMs.</summary>
+Public Class Servizio
+    Inherits ServiceProcess.ServiceBase
+
+    Private Ciclo As Threading.Thread
+
+    Public Sub New()
+        ServiceName = "VelvirexServerUpdate"
+    End Sub
+
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        Dim f As New Functions
+        f.InizializzaBITS()
+        Ciclo = New Threading.Thread(Sub()
+                                         Do
+                                             f.Controlla(False)
+                                             Threading.Thread.Sleep(CInt(Impostazione("DownloadIntervalMs")))
+                                         Loop
+                                     End Sub)
+        Ciclo.IsBackground = True
+        Ciclo.Start()
+    End Sub
+
+    ''' <summary>Ends the run even while it waits (for NET STOP, which a refused login runs, among others).</summary>
+    Protected Overrides Sub OnStop()
+        Ciclo.Abort()
+    End Sub
+
+End Class
