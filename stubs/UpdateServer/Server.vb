@@ -56,12 +56,6 @@ Module Server
 
     ' Una chiamata SOAP: l'elemento nel Body dice il servizio (namespace) e l'operazione
     Private Sub Soap(ByVal ctx As HttpListenerContext)
-        Dim richiesta As New XmlDocument
-        richiesta.Load(ctx.Request.InputStream)
-        Dim ns As New XmlNamespaceManager(richiesta.NameTable)
-        ns.AddNamespace("soap", NsSoap)
-        Dim op As XmlElement = richiesta.SelectSingleNode("/soap:Envelope/soap:Body/*", ns)
-
         Dim risposta As New MemoryStream
         Dim w As XmlWriter = XmlWriter.Create(risposta, New XmlWriterSettings With {.Encoding = New Text.UTF8Encoding(False)})
         w.WriteStartElement("soap", "Envelope", NsSoap)
@@ -69,6 +63,11 @@ Module Server
         w.WriteAttributeString("xmlns", "xsd", Nothing, "http://www.w3.org/2001/XMLSchema")
         w.WriteStartElement("Body", NsSoap)
         Try
+            Dim richiesta As New XmlDocument
+            richiesta.Load(ctx.Request.InputStream)
+            Dim ns As New XmlNamespaceManager(richiesta.NameTable)
+            ns.AddNamespace("soap", NsSoap)
+            Dim op As XmlElement = richiesta.SelectSingleNode("/soap:Envelope/soap:Body/*", ns)
             If op Is Nothing Then Throw New ApplicationException("Nessuna operazione nel Body")
             Dim nome As String = op.LocalName, sns As String = op.NamespaceURI
             Dim Parametro = Function(p As String) op.SelectSingleNode("*[local-name()='" & p & "']").InnerText
@@ -103,6 +102,7 @@ Module Server
             w.WriteStartElement("Fault", NsSoap)
             w.WriteElementString("faultcode", "", "soap:Server")
             w.WriteElementString("faultstring", "", ex.Message)
+            w.WriteElementString("detail", "", "")
             w.WriteEndElement()
         End Try
         w.WriteEndElement()
