@@ -84,4 +84,53 @@ Public Class SelfUpdateTest
         Assert.Equal("8:2 7:1", Versioni())
     End Sub
 
+    ''' <summary>Runs a program of bin/ to its end.</summary>
+    Private Sub Esegui(ByVal exe As String, Optional ByVal argomenti As String = "")
+        Dim p As Process = Avvia(exe, argomenti)
+        Try
+            Assert.True(p.WaitForExit(60000))
+        Finally
+            Termina(p)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub C1_FermaIlServizioSostituisceLExeELoRiavvia()
+        Dim dir As String = Path.Combine(Cartella, "Servizio")
+        Dim exe As String = Path.Combine(dir, "VelvirexServerUpdate.exe")
+        Directory.CreateDirectory(dir)
+        File.Copy(Path.Combine(Bin, "BITS.dll"), Path.Combine(dir, "BITS.dll"))
+        File.Copy(Path.Combine(Bin, "VelvirexServerUpdate.exe"), exe)
+        ' The new copy: the same service with one byte more.
+        Dim nuovo As Byte() = File.ReadAllBytes(exe)
+        ReDim Preserve nuovo(nuovo.Length)
+        File.WriteAllBytes(Path.Combine(dir, "VelvirexServerUpdateA.exe"), nuovo)
+        Using k As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\PriroRen\VelvirexServerUpdate")
+            k.SetValue("TargetDirVelvirexServerUpdate", dir)
+            k.SetValue("DownloadIntervalMs", 600000)
+        End Using
+        ' What the programs started from here inherit: NET on PATH, the service folder, an event log of files.
+        Environment.SetEnvironmentVariable("PATH", Bin & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("NET_SERVICES_DIR", dir)
+        Environment.SetEnvironmentVariable("BITS_JOBS_DIR", Path.Combine(Cartella, "BITS"))
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & Path.Combine(Cartella, "eventlog"))
+        Dim blocco As String = Path.Combine(dir, "VelvirexServerUpdate.lock")
+        Try
+            Esegui("NET.exe", "START VelvirexServerUpdate")
+            Dim vecchio As Integer = File.ReadAllText(blocco)
+            Esegui("SelfServerUpdate.exe")
+            Assert.Equal(nuovo, File.ReadAllBytes(exe))
+            Assert.False(File.Exists(Path.Combine(dir, "VelvirexServerUpdateA.exe")))
+            Dim servizio As Integer = File.ReadAllText(blocco)
+            Assert.NotEqual(vecchio, servizio)
+            Assert.False(Process.GetProcessById(servizio).HasExited)
+            ' No A copy: the error goes to the event log, the old exe stays.
+            Esegui("SelfServerUpdate.exe")
+            Assert.Equal(nuovo, File.ReadAllBytes(exe))
+            Assert.Contains(Directory.GetFiles(Path.Combine(Cartella, "eventlog"), "*.log", SearchOption.AllDirectories), Function(f) File.ReadAllText(f).Contains("VelvirexServerUpdateA.exe"))
+        Finally
+            Esegui("NET.exe", "STOP VelvirexServerUpdate")
+        End Try
+    End Sub
+
 End Class
