@@ -62,7 +62,7 @@ End Module
 Public Class Servizio
     Inherits ServiceProcess.ServiceBase
 
-    Private Ciclo As Threading.Thread
+    Private Fermo As New Threading.ManualResetEvent(False)
 
     Public Sub New()
         ServiceName = "VelvirexServerUpdate"
@@ -71,19 +71,21 @@ Public Class Servizio
     Protected Overrides Sub OnStart(ByVal args() As String)
         Dim f As New Functions
         f.InizializzaBITS()
-        Ciclo = New Threading.Thread(Sub()
-                                         Do
-                                             f.Controlla(False)
-                                             Threading.Thread.Sleep(CInt(Impostazione("DownloadIntervalMs")))
-                                         Loop
-                                     End Sub)
+        Dim Ciclo As New Threading.Thread(Sub()
+                                              Do
+                                                  f.Controlla(False)
+                                              Loop Until Fermo.WaitOne(CInt(Impostazione("DownloadIntervalMs")))
+                                          End Sub)
         Ciclo.IsBackground = True
         Ciclo.Start()
     End Sub
 
-    ''' <summary>Ends the run even while it waits (for NET STOP, which a refused login runs, among others).</summary>
+    ''' <summary>
+    ''' Ends the runs; one under way ends with the process (it may be the one waiting for this stop: NET STOP after a
+    ''' refused login).
+    ''' </summary>
     Protected Overrides Sub OnStop()
-        Ciclo.Abort()
+        Fermo.Set()
     End Sub
 
 End Class
