@@ -103,7 +103,7 @@ Public Class ClsFile
                                 Errori.Add("Impossibile copiare il seguente file:" & vbCrLf & DestinationPath & vbCrLf & ex.Message)
                             End Try
                             Try
-                                Dim CommandRegister As String = """" & IO.Path.GetDirectoryName(DestinationPath) & "\regasm.exe"" """ & DestinationPath & """ /tlb:""" & TlbPath
+                                Dim CommandRegister As String = """" & IO.Path.GetDirectoryName(DestinationPath) & "\regasm.exe"" """ & DestinationPath & """ /tlb:""" & TlbPath & """"
                                 Shell(CommandRegister, AppWinStyle.Hide, True)
                             Catch ex As Exception
                                 Errori.Add("Impossibile registrare il file:" & vbCrLf & DestinationPath & vbCrLf & ex.Message)

@@ -129,6 +129,7 @@ Module ModuloAvvio
         Dim FrmBarra As New EvviVel.frmBarraProg
 
         Try
+            Errori.Clear()
             FileList = NewVersion.GetNewFiles
 
             FrmBarra.Pb.Minimum = 0
