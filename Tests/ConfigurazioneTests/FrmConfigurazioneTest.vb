@@ -19,6 +19,8 @@ Public Class FrmConfigurazioneTest
             k.SetValue("DirAggiornamenti", dir)
             k.SetValue("PasswordSA", "pw")
             k.SetValue("TargetDirVelvirexServerUpdate", "/opt/app")
+            ' Saved now: Mono would otherwise save them 3 s later, over what the program writes.
+            k.Flush()
         End Using
     End Sub
 
