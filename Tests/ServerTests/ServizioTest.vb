@@ -54,7 +54,6 @@ Public Class ServizioTest
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ComandoNet("STOP")
-        File.Delete(Path.Combine(Bin, "VelvirexServerUpdate.lock"))    ' left by End, mono-service would not start again
         Termina(Server)
         Registry.LocalMachine.DeleteSubKeyTree(Chiave, False)
     End Sub

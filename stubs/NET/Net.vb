@@ -31,6 +31,8 @@ Module Net
                     Console.WriteLine("More help is available by typing NET HELPMSG 2182.")
                     Return 2
                 End If
+                ' Un servizio finito da sé (End) lascia il lock, che mono-service rifiuterebbe: è fermo, si toglie
+                File.Delete(blocco)
                 Console.WriteLine("The " & nome & " service is starting.")
                 Dim psi As New ProcessStartInfo("mono-service", "-l:""" & blocco & """ -d:""" & dir & """ """ & exe & """")
                 psi.UseShellExecute = False
