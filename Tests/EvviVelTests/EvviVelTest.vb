@@ -126,9 +126,10 @@ Public Class EvviVelTest
     Private Sub Mostra(ByVal tasti As String, ByVal attesa As String)
         Dim p As Process = Avvia("EvviVel.exe")
         Try
-            Premi(Finestra(Conf), tasti)
+            Rispondi(Conf, tasti)
             Assert.NotEqual("", Finestra(attesa, 10))
         Finally
+            If Not p.HasExited Then p.Kill() : p.WaitForExit()
             Termina(p)
         End Try
     End Sub
