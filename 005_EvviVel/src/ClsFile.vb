@@ -235,7 +235,7 @@ Public Class ClsFile
 
                     End Try
                     NewVersion.ValidaAggiornamento(ClsNextVersion.EnumEsito.Ok, False)
-                    Call Shell(PathUPDg & "SelfClientUpdate.exe", AppWinStyle.NormalFocus)
+                    Call Shell(IO.Path.GetFullPath(PathUPDg & "SelfClientUpdate.exe"), AppWinStyle.NormalFocus)
                     End
 
                 Catch ex As Exception
