@@ -58,6 +58,8 @@ Public Class frmConfigurazione
         Registry.LocalMachine.CreateSubKey("Software\PriroRen\VelvirexServerUpdate").SetValue("DirAggiornamenti", Funzioni.Mb(TxtPathDownload.Text))
         Registry.LocalMachine.CreateSubKey("Software\PriroRen\VelvirexServerUpdate").SetValue("PasswordSA", TxtPWDSA.Text)
         Registry.LocalMachine.CreateSubKey("Software\PriroRen\VelvirexServerUpdate").SetValue("TargetDirVelvirexServerUpdate", TxtAppPath.Text)
+        ' Saved at once: End follows, and Mono would otherwise save them only later, or not at all if it exits with an error.
+        Registry.LocalMachine.CreateSubKey("Software\PriroRen\VelvirexServerUpdate").Flush()
 
     End Sub
 
