@@ -23,6 +23,12 @@ Public Module Programma
         Return Process.Start(psi)
     End Function
 
+    ''' <summary>Puts bin/ first on PATH, where the programs started from here look for the stand-ins NET and regsvr32.</summary>
+    Public Sub BinNelPath()
+        Dim p As String = Environment.GetEnvironmentVariable("PATH")
+        If Not p.StartsWith(Bin) Then Environment.SetEnvironmentVariable("PATH", Bin & ":" & p)
+    End Sub
+
     ''' <summary>Ends a program that a failed test left running, so that its windows do not answer the next test.</summary>
     Public Sub Termina(ByVal p As Process)
         If Not p.HasExited Then p.Kill()

@@ -56,18 +56,23 @@ Public Class FrmConfigurazioneTest
         End Using
     End Sub
 
-    <Fact>
-    Public Sub D2_OkCreaLaCartellaESalvaConIntervalloMinimo()
-        Salva(Cartella, 120000)
+    ''' <summary>Runs Configurazione, presses Ok and answers its message with Return; True when it has then ended.</summary>
+    Private Function Ok(ByVal attesaMs As Integer) As Boolean
         Dim p As Process = Avvia("Configurazione.exe")
         Try
             Dim id As String = Finestra("Configurazione")
             Premi(id, "Tab Tab Tab Return")
             Premi(Finestra("Configurazione", 10, id), "Return")
-            Assert.True(p.WaitForExit(20000))
+            Return p.WaitForExit(attesaMs)
         Finally
             Termina(p)
         End Try
+    End Function
+
+    <Fact>
+    Public Sub D2_OkCreaLaCartellaESalvaConIntervalloMinimo()
+        Salva(Cartella, 120000)
+        Assert.True(Ok(20000))
         Assert.True(Directory.Exists(Path.Combine(Cartella, "Log")))
         Assert.Equal(300000, CInt(Valore("DownloadIntervalMs")))
         Assert.Equal(Cartella & "\", Valore("DirAggiornamenti"))
@@ -76,15 +81,7 @@ Public Class FrmConfigurazioneTest
     <Fact>
     Public Sub D2_CartellaVuotaRifiutata()
         Salva("", 900000)
-        Dim p As Process = Avvia("Configurazione.exe")
-        Try
-            Dim id As String = Finestra("Configurazione")
-            Premi(id, "Tab Tab Tab Return")
-            Premi(Finestra("Configurazione", 10, id), "Return")
-            Assert.False(p.WaitForExit(3000))
-        Finally
-            Termina(p)
-        End Try
+        Assert.False(Ok(3000))
         Assert.Equal("", Valore("DirAggiornamenti"))
         Assert.Equal(900000, CInt(Valore("DownloadIntervalMs")))
     End Sub

@@ -22,7 +22,7 @@ Public Class EvviVelTest
             Directory.CreateDirectory(d)
         Next
         Environment.SetEnvironmentVariable("REGSVR32_LOG", Log)
-        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(Bin) Then Environment.SetEnvironmentVariable("PATH", Bin & ":" & Environment.GetEnvironmentVariable("PATH"))
+        BinNelPath()
         Salva(Vl)
     End Sub
 

@@ -26,7 +26,7 @@ Public Class ServizioTest
         ' The service's processes, started by this one, see the same.
         Environment.SetEnvironmentVariable("BITS_JOBS_DIR", Path.Combine(Cartella, "bits"))
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & CartellaEventi)
-        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(Bin) Then Environment.SetEnvironmentVariable("PATH", Bin & ":" & Environment.GetEnvironmentVariable("PATH"))
+        BinNelPath()
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         l.Start()
         Dim porta As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
