@@ -39,13 +39,10 @@ Module Net
                 If Environment.GetEnvironmentVariable("MONO_IOMAP") = "" Then psi.EnvironmentVariables("MONO_IOMAP") = "all"
                 Process.Start(psi).WaitForExit()
                 ' mono-service va in background: si aspetta il suo pid nel file di lock e che gestisca SIGTERM
-                For i As Integer = 1 To Attesa * 10
-                    If Pronto(Processo(blocco, nome)) Then
-                        Console.WriteLine("The " & nome & " service was started successfully.")
-                        Return 0
-                    End If
-                    Thread.Sleep(100)
-                Next
+                If Attendi(Function() Pronto(Processo(blocco, nome))) Then
+                    Console.WriteLine("The " & nome & " service was started successfully.")
+                    Return 0
+                End If
                 Console.WriteLine("The " & nome & " service could not be started.")
                 Return 2
             Case "STOP"
@@ -56,25 +53,28 @@ Module Net
                     Return 2
                 End If
                 Console.WriteLine("The " & nome & " service is stopping.")
-                For i As Integer = 1 To Attesa * 10
-                    If Pronto(pid) Then Exit For
-                    Thread.Sleep(100)
-                Next
+                Attendi(Function() Pronto(pid))
                 Process.Start("kill", "-TERM " & pid).WaitForExit()
-                For i As Integer = 1 To Attesa * 10
-                    If Processo(blocco, nome) = 0 Then
-                        File.Delete(blocco)
-                        Console.WriteLine("The " & nome & " service was stopped successfully.")
-                        Return 0
-                    End If
-                    Thread.Sleep(100)
-                Next
+                If Attendi(Function() Processo(blocco, nome) = 0) Then
+                    File.Delete(blocco)
+                    Console.WriteLine("The " & nome & " service was stopped successfully.")
+                    Return 0
+                End If
                 Console.WriteLine("The " & nome & " service could not be stopped.")
                 Return 2
             Case Else
                 Console.WriteLine("Sintassi: NET START|STOP <servizio>")
                 Return 1
         End Select
+    End Function
+
+    ' True appena la condizione è vera, False se non lo diventa entro Attesa secondi
+    Private Function Attendi(ByVal condizione As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To Attesa * 10
+            If condizione() Then Return True
+            Thread.Sleep(100)
+        Next
+        Return False
     End Function
 
     ' Il pid del servizio in esecuzione secondo il file di lock, 0 quando non gira
