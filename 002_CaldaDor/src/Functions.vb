@@ -108,6 +108,7 @@ Public Class Functions
                             Dim job As BITS.Job = m_BITS.GetJob(bjob.JobID)
                             If Not job Is Nothing Then
                                 job.Complete()
+                                m_Jobs.Remove(bjob)
                                 log.Open()
                                 Dim nx As Long = log.ValidateJob(job.ID.ToString)
                                 log.Close()

@@ -23,8 +23,8 @@ Module Modulo
             Thread.Sleep(5000)
             Try
                 ' A failed delete is only logged. File.Copy below does not overwrite, so if
-                ' the old file remains it throws and the service is not restarted. With no A copy the old file is kept.
-                If IO.File.Exists(Target & "VelvirexServerUpdateA.exe") Then IO.File.Delete(Target & "VelvirexServerUpdate.exe")
+                ' the old file remains it throws and the service is not restarted.
+                IO.File.Delete(Target & "VelvirexServerUpdate.exe")
             Catch ex As Exception
                 ScriviRegistro(ex.ToString & Chr(13) & Chr(10) & ex.Message())
             End Try

@@ -7,11 +7,11 @@ Public Class frmConfigurazione
     Public CloseOnCancel As Boolean = True
 
     Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Me.Close()
         If CloseOnCancel Then
             MsgBox("Parametri di configurazione errati." & vbCrLf & "Riavviare il programma per eseguire nuovamente la configurazione.", MsgBoxStyle.Information + MsgBoxStyle.OKOnly, "VelvirexAutoUpdate - Server")
             End
         End If
+        Me.Close()
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

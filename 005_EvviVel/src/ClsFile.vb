@@ -81,7 +81,7 @@ Public Class ClsFile
                             MsgBox("Impossibile aprire le istruzione per l'aggiornamento, scaricarle dal sito internet", MsgBoxStyle.Exclamation)
                         End Try
                     ElseIf Registrare Then
-                        If InStr(DestinationPath, "\DllCrystalNet.dll", CompareMethod.Text) Then
+                        If InStr("\" & IO.Path.GetFileName(DestinationPath), "\DllCrystalNet.dll", CompareMethod.Text) Then
                             Dim TlbPath As String
                             Try
                                 Try

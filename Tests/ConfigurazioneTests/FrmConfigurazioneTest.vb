@@ -92,12 +92,20 @@ Public Class FrmConfigurazioneTest
         Dim p As Process = Avvia("Configurazione.exe")
         Try
             Premi(Finestra("Configurazione"), "Tab Tab Tab Tab Return")
-            Premi(Finestra("VelvirexAutoUpdate - Server", 10), "Return")
+            Dim messaggio As String = Finestra("VelvirexAutoUpdate - Server", 10)
+            Assert.NotEqual("", messaggio)
+            ' The message waits for its answer.
+            Threading.Thread.Sleep(2000)
+            Assert.Equal(messaggio, Finestra("VelvirexAutoUpdate - Server", 1))
+            Assert.False(p.HasExited)
+            Premi(messaggio, "Return")
             Assert.True(p.WaitForExit(20000))
         Finally
             Termina(p)
         End Try
         Assert.False(Directory.Exists(Cartella))
+        Assert.Equal(Cartella, Valore("DirAggiornamenti"))
+        Assert.Equal(900000, CInt(Valore("DownloadIntervalMs")))
     End Sub
 
 End Class

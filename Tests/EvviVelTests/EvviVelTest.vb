@@ -241,11 +241,17 @@ Public Class EvviVelTest
         Dim d As String = Scarica(6, "x.ocx", "DllCrystalNet.dll", "DllCrystalNet.tlb")
         File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(d, "srv.exe"))
         File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(Vl, "regasm.exe"))
-        Gruppi(Gruppo(6, Cf("ClientFiles", Fl("x.ocx", registrare:=True), Fl("srv.exe", registrare:=True), Fl("DllCrystalNet.dll", registrare:=True))))
-        Esegui(Agg, "Tab Return", "ValvoLin Update", "Return")
-        Assert.Equal("6:1", Storia())
-        Assert.Equal({"regsvr32 /s " & Vl & "\x.ocx", "srv /regserver", "regasm " & Vl & "\DllCrystalNet.dll /tlb:" & Vl & "\DllCrystalNet.tlb", ""}, File.ReadAllText(Log).Split(ControlChars.Lf))
+        ' Group 7: DllCrystalNet.dll in a subfolder, beside its own regasm.exe.
+        Scarica(7, "DllCrystalNet.dll", "DllCrystalNet.tlb")
+        File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(Directory.CreateDirectory(Path.Combine(Vl, "crystal")).FullName, "regasm.exe"))
+        Gruppi(Gruppo(7, Cf("ClientFiles", Fl("DllCrystalNet.dll", "ValvoLin", "crystal", True), Fl("DllCrystalNet.tlb", "ValvoLin", "crystal"))),
+               Gruppo(6, Cf("ClientFiles", Fl("x.ocx", registrare:=True), Fl("srv.exe", registrare:=True), Fl("DllCrystalNet.dll", registrare:=True))))
+        Esegui(Agg, "Tab Return", "ValvoLin Update", "Return", Agg, "Tab Return", "ValvoLin Update", "Return")
+        Assert.Equal("7:1 6:1", Storia())
+        Dim sotto As String = Path.Combine(Vl & "\crystal", "DllCrystalNet")
+        Assert.Equal({"regsvr32 /s " & Vl & "\x.ocx", "srv /regserver", "regasm " & Vl & "\DllCrystalNet.dll /tlb:" & Vl & "\DllCrystalNet.tlb", "regasm " & sotto & ".dll /tlb:" & sotto & ".tlb", ""}, File.ReadAllText(Log).Split(ControlChars.Lf))
         Assert.True(File.Exists(Path.Combine(Vl, "DllCrystalNet.tlb")))
+        Assert.True(File.Exists(Path.Combine(Vl, "crystal", "DllCrystalNet.tlb")))
     End Sub
 
     <Fact>

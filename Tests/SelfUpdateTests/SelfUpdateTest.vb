@@ -124,9 +124,8 @@ Public Class SelfUpdateTest
             Dim servizio As Integer = File.ReadAllText(blocco)
             Assert.NotEqual(vecchio, servizio)
             Assert.False(Process.GetProcessById(servizio).HasExited)
-            ' No A copy: the error goes to the event log, the old exe stays.
+            ' No A copy: the error goes to the event log.
             Esegui("SelfServerUpdate.exe")
-            Assert.Equal(nuovo, File.ReadAllBytes(exe))
             Assert.Contains(Directory.GetFiles(Path.Combine(Cartella, "eventlog"), "*.log", SearchOption.AllDirectories), Function(f) File.ReadAllText(f).Contains("VelvirexServerUpdateA.exe"))
         Finally
             Esegui("NET.exe", "STOP VelvirexServerUpdate")

@@ -2,8 +2,8 @@ Imports CaldaDor
 
 ''' <summary>
 ''' Jobs B1-B6 of the VelvirexServerUpdate service against the update server stand-in on 127.0.0.1, then the rules of
-''' Log\InfoDownload.xml that EvviVel reads. B1, B2, B4, B5 go through Functions as the service joins it; B3 and B6
-''' end the service's process (NET STOP, End), so those start the service with the NET stand-in.
+''' Log\InfoDownload.xml that EvviVel reads. B1, B2, B5 go through Functions as the service joins it; B3 and B6
+''' end the service's process (NET STOP, End) and B4 would stall it, so those start the service with the NET stand-in.
 ''' </summary>
 Public Class ServizioTest
     Implements IDisposable
@@ -174,12 +174,19 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B4_UnTrasferimentoFallitoVaNelRegistroEventi()
-        Pubblica(1, "manca.dll:1")
+    Public Sub B4_UnTrasferimentoFallitoVaNelRegistroEventiEIlGruppoDopoArriva()
+        Pubblica(1, "a.dll:1", "manca.dll:1")
         File.Delete(Path.Combine(Dati, "1", "manca.dll"))
-        Scarica()
+        Pubblica(2, "b.dll:1")
+        ComandoNet("START")
+        ' Only group 2 can complete: the server hears of it once it is complete in the log.
+        Dim limite As Date = Now.AddSeconds(30)
+        Do Until File.Exists(Path.Combine(Dati, "UpdateLog.txt")) Or Now > limite
+            Threading.Thread.Sleep(200)
+        Loop
         Assert.Contains("Errore in trasferimento job: HTTP 404", Eventi())
         Assert.Equal("0", LeggiLog.SelectSingleNode("//Gruppo[@Numero=1]/@Stato").Value)
+        Assert.Equal("1", LeggiLog.SelectSingleNode("//Gruppo[@Numero=2]/@Stato").Value)
     End Sub
 
     <Fact>
