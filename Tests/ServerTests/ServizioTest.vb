@@ -111,6 +111,15 @@ Public Class ServizioTest
         Return True
     End Function
 
+    ''' <summary>True once the file is there, waiting up to the seconds given.</summary>
+    Private Function AttendiFile(ByVal percorso As String, ByVal secondi As Integer) As Boolean
+        Dim limite As Date = Now.AddSeconds(secondi)
+        Do Until File.Exists(percorso) Or Now > limite
+            Threading.Thread.Sleep(200)
+        Loop
+        Return File.Exists(percorso)
+    End Function
+
     Private Function LeggiLog() As XmlDocument
         Dim doc As New XmlDocument
         doc.Load(Path.Combine(Scaricati, "Log", "InfoDownload.xml"))
@@ -180,10 +189,7 @@ Public Class ServizioTest
         Pubblica(2, "b.dll:1")
         ComandoNet("START")
         ' Only group 2 can complete: the server hears of it once it is complete in the log.
-        Dim limite As Date = Now.AddSeconds(30)
-        Do Until File.Exists(Path.Combine(Dati, "UpdateLog.txt")) Or Now > limite
-            Threading.Thread.Sleep(200)
-        Loop
+        Assert.True(AttendiFile(Path.Combine(Dati, "UpdateLog.txt"), 30))
         Assert.Contains("Errore in trasferimento job: HTTP 404", Eventi())
         Assert.Equal("0", LeggiLog.SelectSingleNode("//Gruppo[@Numero=1]/@Stato").Value)
         Assert.Equal("1", LeggiLog.SelectSingleNode("//Gruppo[@Numero=2]/@Stato").Value)
@@ -203,11 +209,7 @@ Public Class ServizioTest
         ScriviProgramma(Path.Combine(Programmi, "SelfServerUpdate.exe"), Path.Combine(Cartella, "avviato"))
         Assert.True(ServizioFinito(30))
         Assert.Equal("VelvirexServerUpdate.exe", File.ReadAllText(Path.Combine(Programmi, "VelvirexServerUpdateA.exe")))
-        Dim limite As Date = Now.AddSeconds(10)
-        Do Until File.Exists(Path.Combine(Cartella, "avviato")) Or Now > limite
-            Threading.Thread.Sleep(200)
-        Loop
-        Assert.True(File.Exists(Path.Combine(Cartella, "avviato")))
+        Assert.True(AttendiFile(Path.Combine(Cartella, "avviato"), 10))
     End Sub
 
     <Fact>
