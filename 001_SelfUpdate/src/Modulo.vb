@@ -37,7 +37,8 @@ Module Modulo
             WaitClosingTecnoServerUpdate()
 
             Try
-                System.IO.File.Delete(TargetDir & "EvviVel.exe")
+                ' The working exe goes only when its replacement is there.
+                If System.IO.File.Exists(TargetDir & "EvviVelA.exe") Then System.IO.File.Delete(TargetDir & "EvviVel.exe")
             Catch err As Exception
                 MsgBox(err.ToString)
                 MsgBox(err.Message)
@@ -129,7 +130,7 @@ Module Modulo
 
         Dim Xml As New System.Xml.XmlDocument
         Try
-            Dim TargetDir As String = Funzioni.Mb(Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel").GetValue("TargetDirEvviVel", System.IO.Path.GetDirectoryName(Application.ExecutablePath)))
+            Dim TargetDir As String = Funzioni.Mb(If(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\VB and VBA Program Settings\EvviVel", "TargetDirEvviVel", Nothing), System.IO.Path.GetDirectoryName(Application.ExecutablePath)))
             Xml.Load(TargetDir & "Temp.xml")
             Return Xml.SelectSingleNode("descendant::Versione")
         Catch ex As Exception
@@ -144,7 +145,7 @@ Module Modulo
         Dim Versione As Long
 
         Try
-            Dim TargetDir As String = Funzioni.Mb(Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel").GetValue("TargetDirEvviVel", System.IO.Path.GetDirectoryName(Application.ExecutablePath)))
+            Dim TargetDir As String = Funzioni.Mb(If(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\VB and VBA Program Settings\EvviVel", "TargetDirEvviVel", Nothing), System.IO.Path.GetDirectoryName(Application.ExecutablePath)))
             Xml.Load(TargetDir & "Temp.xml")
             ' Numero is converted to Long. A missing or non-numeric value gives -1.
             Versione = Xml.SelectSingleNode("descendant::Versione").Attributes("Numero").Value

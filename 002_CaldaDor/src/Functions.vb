@@ -121,7 +121,7 @@ Public Class Functions
                                 End If
                             End If
                         Catch ex As Exception
-
+                            Modulo.ScriviRegistro(ex.Message & vbCrLf & ex.ToString & ex.StackTrace)
                         End Try
                     Case BITS.JobState.BG_JOB_STATE_ERROR
                         Try
@@ -207,15 +207,15 @@ Public Class Functions
             sfile = Dir(Modulo.PathDownload & Gruppo & "\*.*")
             Do While sfile <> ""
                 If UCase(sfile.Substring(sfile.Length - 4)) = ".ZIP" Then
-                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & sfile, Modulo.PathDownload & Gruppo & "\" & sfile.Replace(".zip", ".rpt"))
+                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & sfile, Modulo.PathDownload & Gruppo & "\" & Replace(sfile, ".zip", ".rpt", , , CompareMethod.Text))
                     IO.File.Delete(Modulo.PathDownload & Gruppo & "\" & sfile)
                 End If
                 If UCase(sfile.Substring(sfile.Length - 4)) = ".RAR" Then
-                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & sfile, Modulo.PathDownload & Gruppo & "\" & sfile.Replace(".rar", ".tlb"))
+                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & sfile, Modulo.PathDownload & Gruppo & "\" & Replace(sfile, ".rar", ".tlb", , , CompareMethod.Text))
                     IO.File.Delete(Modulo.PathDownload & Gruppo & "\" & sfile)
                 End If
                 If UCase(sfile.Substring(sfile.Length - 4)) = ".CAB" Then
-                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & sfile, Modulo.PathDownload & Gruppo & "\" & sfile.Replace(".cab", ""))
+                    IO.File.Copy(Modulo.PathDownload & Gruppo & "\" & sfile, Modulo.PathDownload & Gruppo & "\" & Replace(sfile, ".cab", "", , , CompareMethod.Text))
                     IO.File.Delete(Modulo.PathDownload & Gruppo & "\" & sfile)
                 End If
                 If UCase(sfile) = "SCRIPT.TXT" Then
@@ -268,7 +268,7 @@ Public Class Functions
 
                             'Crea un nuovo job
                             job = m_BITS.CreateJob("ValvoLin_" & row("File"), ngrp)
-                            job.AddFile(Modulo.PathDownload & ngrp.ToString & "\" & row("File"), HttpUtility.HtmlEncode(Modulo.UrlDownload & ngrp.ToString & "/" & row("File")))
+                            job.AddFile(Modulo.PathDownload & ngrp.ToString & "\" & row("File"), HttpUtility.UrlPathEncode(Modulo.UrlDownload & ngrp.ToString & "/" & row("File")))
                             job.ResumeJob()
 
                             'aggiunge il job alla collection da controllare

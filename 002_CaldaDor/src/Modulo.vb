@@ -49,8 +49,8 @@ Module Modulo
     Sub ScriviRegistro(ByVal Msg As String)
         Dim d As New EventLog
 
-        If Not EventLog.SourceExists("Valvolin") Then
-            EventLog.CreateEventSource("Valvolin", "Application")
+        If Not EventLog.SourceExists("VelvirexServerUpdate") Then
+            EventLog.CreateEventSource("VelvirexServerUpdate", "Application")
         End If
         d.Source = "VelvirexServerUpdate"
         d.WriteEntry(Msg)

@@ -60,9 +60,9 @@ Public Class clsLog
     ''' <summary>The name Functions.RinominaFiles gives the file on arrival, the one the client looks for.</summary>
     Private Function NomeRinominato(ByVal File As String) As String
         Select Case UCase(Right(File, 4))
-            Case ".ZIP" : Return File.Replace(".zip", ".rpt")
-            Case ".RAR" : Return File.Replace(".rar", ".tlb")
-            Case ".CAB" : Return File.Replace(".cab", "")
+            Case ".ZIP" : Return Replace(File, ".zip", ".rpt", , , CompareMethod.Text)
+            Case ".RAR" : Return Replace(File, ".rar", ".tlb", , , CompareMethod.Text)
+            Case ".CAB" : Return Replace(File, ".cab", "", , , CompareMethod.Text)
         End Select
         If UCase(File) = "SCRIPT.TXT" Then Return "Script.sql"
         Return File

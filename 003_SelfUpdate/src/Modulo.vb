@@ -23,8 +23,9 @@ Module Modulo
             Thread.Sleep(5000)
             Try
                 ' A failed delete is only logged. File.Copy below does not overwrite, so if
-                ' the old file remains it throws and the service is not restarted.
-                IO.File.Delete(Target & "VelvirexServerUpdate.exe")
+                ' the old file remains it throws and the old service is started again.
+                ' The old file goes only when its replacement is there.
+                If IO.File.Exists(Target & "VelvirexServerUpdateA.exe") Then IO.File.Delete(Target & "VelvirexServerUpdate.exe")
             Catch ex As Exception
                 ScriviRegistro(ex.ToString & Chr(13) & Chr(10) & ex.Message())
             End Try
@@ -40,9 +41,11 @@ Module Modulo
             ' The delivered copy is removed only after the new program file exists.
             IO.File.Delete(Target & "VelvirexServerUpdateA.exe")
 
-            Shell("NET START VelvirexServerUpdate", vbHide, True)
         Catch ex As Exception
             ScriviRegistro(ex.ToString)
+        Finally
+            ' Started again whether or not the swap worked.
+            Shell("NET START VelvirexServerUpdate", vbHide, True)
         End Try
         End
     End Sub
@@ -50,8 +53,8 @@ Module Modulo
     Sub ScriviRegistro(ByVal Msg As String)
         Dim d As New EventLog
 
-        If Not EventLog.SourceExists("Valvolin") Then
-            EventLog.CreateEventSource("Valvolin", "Application")
+        If Not EventLog.SourceExists("VelvirexServerUpdate") Then
+            EventLog.CreateEventSource("VelvirexServerUpdate", "Application")
         End If
         d.Source = "VelvirexServerUpdate"
         d.WriteEntry(Msg)

@@ -130,6 +130,7 @@ Public Class ClsFile
                             Dim Comando As String
                             Try
                                 Comando = "regsvr32 /u /s """ & DestinationPath & """"
+                                Shell(Comando, AppWinStyle.Hide, True)
                                 Kill(DestinationPath)
                             Catch ex As Exception
 
@@ -147,8 +148,8 @@ Public Class ClsFile
                             End Try
                         End If
                     ElseIf InStr(DestinationPath, "Script.sql", CompareMethod.Text) Then
+                        Dim sCon As New OdbcConnection
                         Try
-                            Dim sCon As New OdbcConnection
                             Dim sCmd As New OdbcCommand
                             Dim sRsDBs As OdbcDataReader
                             Dim sCmdDBs As String
@@ -166,6 +167,7 @@ Public Class ClsFile
                             sRsDBs.Close()
                             sCon.Close()
                         Catch ex As Exception
+                            sCon.Close()
                             Errori.Add("Impossibile eseguire script database" & vbCrLf & ex.Message)
                         End Try
                     Else
@@ -211,12 +213,14 @@ Public Class ClsFile
                         Catch exrg As Exception
                             PathUPDg = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
                         End Try
+                        Key.Close()
                     Else
                         PathUPDg = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
                         Try
-                            CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\EvviVel")
+                            CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\EvviVel").Close()
                             Dim myReg As RegistryKey = CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel", True)
                             myReg.SetValue("TargetDirEvviVel", PathUPDg)
+                            myReg.Close()
                         Catch exr As Exception
 
                         End Try
@@ -266,12 +270,14 @@ Public Class ClsFile
             End If
             sRsVer.Close()
 
+            ' A script that another PC holds is tried again each second, for five minutes at most; a missing one not at all.
+            Dim Limite As Date = Now.AddMinutes(5)
             Do
                 Try
                     FileOpen(1, PercorsoFile, OpenMode.Input, OpenAccess.Read, OpenShare.LockRead)
                     Exit Do
-                Catch ex1 As Exception
-
+                Catch ex1 As Exception When File.Exists(PercorsoFile) AndAlso Now < Limite
+                    Threading.Thread.Sleep(1000)
                 End Try
             Loop
             sqlCmd = ""
@@ -285,10 +291,14 @@ Public Class ClsFile
                     sqlCmd = sqlCmd & " " & linea
                 End If
             Loop While EOF(1) = False
+            ' The last batch, when no GO follows it.
+            If Trim(sqlCmd) <> "" Then sCmd.CommandText = sqlCmd : sCmd.ExecuteNonQuery()
             FileClose(1)
+            sCon.Close()
 
         Catch ex As Exception
             FileClose(1)
+            sCon.Close()
             Errori.Add("Impossibile eseguire script database" & vbCrLf & ex.Message)
         End Try
     End Sub

@@ -14,7 +14,7 @@ Public Class ClsNextVersion
     Public Function IsSelfUpdate() As Boolean
         If Version = -1 Then Return False
         Try
-            If GetSelfUpdateFiles() IsNot Nothing Then Return True
+            If GetSelfUpdateFiles()?.Count > 0 Then Return True
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

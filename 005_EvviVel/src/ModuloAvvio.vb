@@ -139,14 +139,14 @@ Module ModuloAvvio
             FrmBarra.Show()
             FrmBarra.Refresh()
 
-            ' An exception stops the remaining files and is only shown.
+            ' An exception stops the remaining files and goes into the list of errors.
             For Each x In FileList
                 x.Update(NewVersion)
                 FrmBarra.Pb.Value += 1
             Next
 
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Errori.Add(ex.Message)
         End Try
 
         FrmBarra.Close()

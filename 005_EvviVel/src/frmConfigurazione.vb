@@ -30,9 +30,11 @@ Public Class frmConfigurazione
                     Exit Sub
                 End If
                 ' Nothing is written under Percorsi until every check has passed.
-                Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").SetValue("TargetDir", Mb(TxtValvoLin.Text))
-                Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").SetValue("CartellaAggiornamenti", Mb(TxtServer.Text))
-                Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").SetValue("PathRPT", Mb(TxtReport.Text))
+                Using Percorsi As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi")
+                    Percorsi.SetValue("TargetDir", Mb(TxtValvoLin.Text))
+                    Percorsi.SetValue("CartellaAggiornamenti", Mb(TxtServer.Text))
+                    Percorsi.SetValue("PathRPT", Mb(TxtReport.Text))
+                End Using
                 Me.Close()
                 Exit Sub
             End If

@@ -15,6 +15,8 @@ Public Class frmMessaggi
 
     Private Sub Txt_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Txt.KeyDown
         e.Handled = True
+        ' No typed character reaches the text either.
+        e.SuppressKeyPress = True
     End Sub
 
     Private Sub BtnNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnNext.Click

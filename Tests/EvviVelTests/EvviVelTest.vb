@@ -219,6 +219,12 @@ Public Class EvviVelTest
                Agg, "Tab Return", "ValvoLin Update - Errori", "Tab Tab Return")
         Assert.Equal("4:1 3:2", Storia())
         Assert.Equal("1", Valore("AutoUpdate", "Stato"))
+        ' A file stands where the destination folder goes: the list of files fails, and that is an error too.
+        File.WriteAllText(Path.Combine(Vl, "blocco"), "")
+        Scarica(6, "e.txt")
+        Gruppi(Gruppo(6, Cf("ClientFiles", Fl("e.txt", "ValvoLin", "blocco"))))
+        Esegui("EvviVel", "Return", Agg, "Tab Return", "EvviVel", "Return", "ValvoLin Update - Errori", "Tab Return", "ValvoLin Update", "Return")
+        Assert.Equal("6:2 4:1 3:2", Storia())
     End Sub
 
     <Fact>
@@ -249,7 +255,7 @@ Public Class EvviVelTest
         Esegui(Agg, "Tab Return", "ValvoLin Update", "Return", Agg, "Tab Return", "ValvoLin Update", "Return")
         Assert.Equal("7:1 6:1", Storia())
         Dim sotto As String = Path.Combine(Vl & "\crystal", "DllCrystalNet")
-        Assert.Equal({"regsvr32 /s " & Vl & "\x.ocx", "srv /regserver", "regasm " & Vl & "\DllCrystalNet.dll /tlb:" & Vl & "\DllCrystalNet.tlb", "regasm " & sotto & ".dll /tlb:" & sotto & ".tlb", ""}, File.ReadAllText(Log).Split(ControlChars.Lf))
+        Assert.Equal({"regsvr32 /u /s " & Vl & "\x.ocx", "regsvr32 /s " & Vl & "\x.ocx", "srv /regserver", "regasm " & Vl & "\DllCrystalNet.dll /tlb:" & Vl & "\DllCrystalNet.tlb", "regasm " & sotto & ".dll /tlb:" & sotto & ".tlb", ""}, File.ReadAllText(Log).Split(ControlChars.Lf))
         Assert.True(File.Exists(Path.Combine(Vl, "DllCrystalNet.tlb")))
         Assert.True(File.Exists(Path.Combine(Vl, "crystal", "DllCrystalNet.tlb")))
     End Sub

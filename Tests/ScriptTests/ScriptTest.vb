@@ -44,13 +44,13 @@ Public Class ScriptTest
         End Using
     End Function
 
-    ''' <summary>A group 7 whose only client file is this Script.sql, installed as Main does; gives Errori.</summary>
+    ''' <summary>A group 7 whose only client file is this Script.sql (Nothing: none downloaded), installed as Main does; gives Errori.</summary>
     Private Function Installa(ByVal script As String) As ArrayList
         If Directory.Exists(Cartella) Then Directory.Delete(Cartella, True)
         Directory.CreateDirectory(Path.Combine(Cartella, "Download", "7"))
         Directory.CreateDirectory(Path.Combine(Cartella, "Download", "Log"))
         Directory.CreateDirectory(Path.Combine(Cartella, "ValvoLin"))
-        File.WriteAllText(Path.Combine(Cartella, "Download", "7", "Script.sql"), script)
+        If script IsNot Nothing Then File.WriteAllText(Path.Combine(Cartella, "Download", "7", "Script.sql"), script)
         File.WriteAllText(Path.Combine(Cartella, "Download", "Log", "InfoDownload.xml"),
             "<Gruppi><Gruppo Numero=""7"" Stato=""1"" Messaggio=""0""><Descrizione>Script</Descrizione><ClientFiles>" &
             "<File RelativePath=""ValvoLin"" DestinationPath="""" Registare=""False"">Script.sql</File></ClientFiles></Gruppo></Gruppi>")
@@ -82,9 +82,11 @@ Public Class ScriptTest
     End Sub
 
     <Fact>
-    Public Sub E7_BatchInErroreElencato()
+    Public Sub E7_BatchInErroreOScriptMancanteElencati()
         Dim errori As ArrayList = Installa("SELECT * FROM NonEsiste" & vbCrLf & "GO" & vbCrLf)
         Assert.Contains(errori.Cast(Of String), Function(e) e.StartsWith("Impossibile eseguire script database") And e.Contains("nonesiste"))
+        Assert.True(Threading.Tasks.Task.Run(Sub() errori = Installa(Nothing)).Wait(30000))
+        Assert.Contains(errori.Cast(Of String), Function(e) e.StartsWith("Impossibile eseguire script database"))
     End Sub
 
 End Class

@@ -58,6 +58,22 @@ Public Class SelfUpdateTest
         Assert.Equal("nuovo", File.ReadAllText(vecchio))
         Assert.False(File.Exists(Path.Combine(DirEvviVel, "EvviVelA.exe")))
         Assert.Equal("8:1 7:1", Versioni())
+        ' With no EvviVel key, a copy of the updater works in its own folder.
+        Registry.CurrentUser.DeleteSubKeyTree("Software\VB and VBA Program Settings\EvviVel")
+        For Each f As String In Directory.GetFiles(Bin, "System.*.dll").Concat({Path.Combine(Bin, "SelfClientUpdate.exe")})
+            File.Copy(f, Path.Combine(DirEvviVel, Path.GetFileName(f)))
+        Next
+        File.WriteAllText(Path.Combine(DirEvviVel, "EvviVelA.exe"), "ancora")
+        File.WriteAllText(Path.Combine(DirEvviVel, "Temp.xml"), "<Versioni><Versione Numero=""9""><Data /><Descrizione /><Esito>1</Esito></Versione></Versioni>")
+        p = Avvia(Path.Combine(DirEvviVel, "SelfClientUpdate.exe"))
+        Try
+            Premi(Finestra("ValvoLin Update"), "Return")
+            Assert.True(p.WaitForExit(20000))
+        Finally
+            Termina(p)
+        End Try
+        Assert.Equal("ancora", File.ReadAllText(vecchio))
+        Assert.Equal("9:1 8:1 7:1", Versioni())
     End Sub
 
     ''' <summary>Runs SelfClientUpdate with no EvviVelA.exe and answers its error dialog, which names version 8.</summary>
@@ -77,11 +93,13 @@ Public Class SelfUpdateTest
     <Fact>
     Public Sub A2_SenzaCopiaNuovaRipetiLasciaLaStoriaIgnoraRegistraErrore()
         PreparaClient()
+        File.WriteAllText(Path.Combine(DirEvviVel, "EvviVel.exe"), "vecchio")
         ' The focus starts in the error text: Tab reaches Ignora, Tab Tab the retry button.
         Fallisce("Tab Tab Return", False)
         Assert.Equal("7:1", Versioni())
         Fallisce("Tab Return", True)
         Assert.Equal("8:2 7:1", Versioni())
+        Assert.Equal("vecchio", File.ReadAllText(Path.Combine(DirEvviVel, "EvviVel.exe")))
     End Sub
 
     ''' <summary>Runs a program of bin/ to its end.</summary>
@@ -124,9 +142,11 @@ Public Class SelfUpdateTest
             Dim servizio As Integer = File.ReadAllText(blocco)
             Assert.NotEqual(vecchio, servizio)
             Assert.False(Process.GetProcessById(servizio).HasExited)
-            ' No A copy: the error goes to the event log.
+            ' No A copy: the error goes to the event log; the exe stays and the service runs again.
             Esegui("SelfServerUpdate.exe")
             Assert.Contains(Directory.GetFiles(Path.Combine(Cartella, "eventlog"), "*.log", SearchOption.AllDirectories), Function(f) File.ReadAllText(f).Contains("VelvirexServerUpdateA.exe"))
+            Assert.Equal(nuovo, File.ReadAllBytes(exe))
+            Assert.False(Process.GetProcessById(File.ReadAllText(blocco)).HasExited)
         Finally
             Esegui("NET.exe", "STOP VelvirexServerUpdate")
         End Try
