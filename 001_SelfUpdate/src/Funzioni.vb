@@ -6,13 +6,10 @@ Public Class Funzioni
     ''' Ensures a trailing backslash: "C:\App" becomes "C:\App\". An empty path stays empty.
     ''' </summary>
     Public Shared Function Mb(ByVal path As String) As String
-        Dim c As String
-
         If path = "" Then
             Return ""
         Else
-            c = path.Substring(path.Length - 1, 1)
-            If c = "\" Then
+            If path.Substring(path.Length - 1, 1) = "\" Then
                 Return path
             Else
                 Return path & "\"
@@ -23,19 +20,15 @@ Public Class Funzioni
 
     Public Shared Function Fc(ByVal x As String) As String
 
-        Dim Y As String
         ' Quotes a string literal and doubles embedded quotes: O'Hara becomes 'O''Hara'.
-        Y = "'" & Replace(x, "'", "''") & "'"
-        Return Y
+        Return "'" & Replace(x, "'", "''") & "'"
 
     End Function
 
     Public Shared Function Fd(ByVal x As DateTime) As String
 
-        Dim Y As String
         ' Month comes first, with no zero padding.
-        Y = "#" & x.Month & "-" & x.Day & "-" & x.Year & "#"
-        Return Y
+        Return "#" & x.Month & "-" & x.Day & "-" & x.Year & "#"
 
     End Function
 

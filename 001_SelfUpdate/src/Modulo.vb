@@ -8,7 +8,7 @@ Module Modulo
 
         Application.EnableVisualStyles()
         Dim Uscita As Boolean = False
-        Dim Uscita1 As Boolean
+        Dim InAttesa As Boolean
         Dim Frm As New frmErrori
         Dim FrmAttendi As New frmAttendi
 
@@ -34,7 +34,7 @@ Module Modulo
 
             ' The old exe cannot be deleted while a process still runs from it, so this blocks
             ' until none is found.
-            WaitClosingTecnoServerUpdate()
+            WaitClosingEvviVel()
 
             Try
                 ' The working exe goes only when its replacement is there.
@@ -51,12 +51,12 @@ Module Modulo
 
             ' Polls once a second until the copy is visible, with no time limit.
             Do
-                Uscita1 = False
+                InAttesa = False
                 If System.IO.File.Exists(TargetDir & "EvviVel.exe") = False Then
                     Threading.Thread.Sleep(1000)
-                    Uscita1 = True
+                    InAttesa = True
                 End If
-            Loop While Uscita1
+            Loop While InAttesa
 
             ' The staged copy is removed only after the new exe exists.
             System.IO.File.Delete(TargetDir & "EvviVelA.exe")
@@ -110,14 +110,14 @@ Module Modulo
 
         Try
 
-            Dim FigliEspanso As System.Xml.XmlNode = GetNode()
-            If Not FigliEspanso Is Nothing Then
-                FigliEspanso.SelectSingleNode("descendant::Esito").InnerText = Esito
+            Dim NodoVersione As System.Xml.XmlNode = GetNode()
+            If Not NodoVersione Is Nothing Then
+                NodoVersione.SelectSingleNode("descendant::Esito").InnerText = Esito
             End If
 
-            FigliEspanso = Xd.ImportNode(FigliEspanso, True)
+            NodoVersione = Xd.ImportNode(NodoVersione, True)
             ' The newest entry goes first.
-            Xd.DocumentElement.InsertBefore(FigliEspanso, Xd.DocumentElement.FirstChild)
+            Xd.DocumentElement.InsertBefore(NodoVersione, Xd.DocumentElement.FirstChild)
 
             Xd.Save(Dirfile)
 
@@ -157,7 +157,7 @@ Module Modulo
 
     End Function
 
-    Private Sub WaitClosingTecnoServerUpdate()
+    Private Sub WaitClosingEvviVel()
 
         Dim c As Boolean
         Do
@@ -166,7 +166,7 @@ Module Modulo
                 Try
                     ' MainModule throws for processes that cannot be inspected, and those are
                     ' skipped. The name match ignores case.
-                    If p.MainModule.ModuleName.ToString.ToUpper = "EvviVel.exe".ToUpper Then
+                    If p.MainModule.ModuleName.ToUpper = "EvviVel.exe".ToUpper Then
                         Threading.Thread.Sleep(10)
                         c = True
                     End If

@@ -6,11 +6,11 @@ Module Modulo
 
     Sub main()
         Dim Target As String
-        Dim TryDelete As Boolean
+        Dim InAttesa As Boolean
 
         Try
             If Registry.LocalMachine.OpenSubKey("Software\PriroRen\VelvirexServerUpdate") IsNot Nothing Then
-                Target = CType(Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\PriroRen\VelvirexServerUpdate").GetValue("TargetDirVelvirexServerUpdate", ""), String)
+                Target = Registry.LocalMachine.OpenSubKey("Software\PriroRen\VelvirexServerUpdate").GetValue("TargetDirVelvirexServerUpdate", "")
             End If
         Catch ex As Exception
             ScriviRegistro(ex.ToString)
@@ -27,17 +27,17 @@ Module Modulo
                 ' The old file goes only when its replacement is there.
                 If IO.File.Exists(Target & "VelvirexServerUpdateA.exe") Then IO.File.Delete(Target & "VelvirexServerUpdate.exe")
             Catch ex As Exception
-                ScriviRegistro(ex.ToString & Chr(13) & Chr(10) & ex.Message())
+                ScriviRegistro(ex.ToString & vbCrLf & ex.Message())
             End Try
 
             IO.File.Copy(Target & "VelvirexServerUpdateA.exe", Target & "VelvirexServerUpdate.exe")
             Do
-                TryDelete = False
+                InAttesa = False
                 If IO.File.Exists(Target & "VelvirexServerUpdate.exe") = False Then
                     Thread.Sleep(1000)
-                    TryDelete = True
+                    InAttesa = True
                 End If
-            Loop Until TryDelete = False
+            Loop Until InAttesa = False
             ' The delivered copy is removed only after the new program file exists.
             IO.File.Delete(Target & "VelvirexServerUpdateA.exe")
 
