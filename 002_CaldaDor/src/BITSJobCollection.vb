@@ -82,11 +82,9 @@ Public Class BITSJobEnumerator
     Implements IEnumerator
 
     Dim baseEnumerator As IEnumerator
-    Dim temp As IEnumerable
 
     Public Sub New(ByVal mappings As BITSJobCollection)
-        Me.temp = CType(mappings, IEnumerable)
-        Me.baseEnumerator = temp.GetEnumerator
+        Me.baseEnumerator = CType(mappings, IEnumerable).GetEnumerator
     End Sub
 
     Public ReadOnly Property Current As BITSJob

@@ -53,8 +53,6 @@ Public Class Functions
 
     Private Sub LeggiJobInLog(ByVal mgr As BITS.Manager)
 
-        Dim nullid As New Guid("00000000000000000000000000000000")
-
         Dim ndoc As New Xml.XmlDocument
         Dim nFile As Xml.XmlNode
         Dim nFiles As Xml.XmlNodeList
@@ -70,7 +68,7 @@ Public Class Functions
                 nFiles = nNode.SelectNodes("descendant::File[@Stato=1]")
                 For Each nFile In nFiles
 
-                    Dim newJob As New BITSJob(mgr, nullid)
+                    Dim newJob As New BITSJob(mgr, Guid.Empty)
                     newJob.JobVersione = nNode.Attributes("Numero").InnerText
                     newJob.JobProgress = 1
                     newJob.JobStatus = BITS.JobState.BG_JOB_STATE_TRANSFERRED
