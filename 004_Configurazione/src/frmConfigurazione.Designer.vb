@@ -20,8 +20,8 @@ Partial Class frmConfigurazione
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents BtnOk As System.Windows.Forms.Button
+    Friend WithEvents BtnAnnulla As System.Windows.Forms.Button
     Friend WithEvents TxtUrlDownload As System.Windows.Forms.TextBox
     Friend WithEvents TxtUrlServer As System.Windows.Forms.TextBox
     Friend WithEvents TxtInterval As System.Windows.Forms.TextBox
@@ -43,8 +43,8 @@ Partial Class frmConfigurazione
         Me.Label3 = New System.Windows.Forms.Label
         Me.TxtInterval = New System.Windows.Forms.TextBox
         Me.Label4 = New System.Windows.Forms.Label
-        Me.Button1 = New System.Windows.Forms.Button
-        Me.Button2 = New System.Windows.Forms.Button
+        Me.BtnOk = New System.Windows.Forms.Button
+        Me.BtnAnnulla = New System.Windows.Forms.Button
         Me.TxtPathDownload = New System.Windows.Forms.TextBox
         Me.Label1 = New System.Windows.Forms.Label
         Me.TxtPWDSA = New System.Windows.Forms.TextBox
@@ -104,19 +104,19 @@ Partial Class frmConfigurazione
         Me.Label4.Text = "Intervallo download (minuti)"
         Me.Label4.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
-        'Button1
+        'BtnOk
         '
-        Me.Button1.Location = New System.Drawing.Point(552, 192)
-        Me.Button1.Name = "Button1"
-        Me.Button1.TabIndex = 13
-        Me.Button1.Text = "Ok"
+        Me.BtnOk.Location = New System.Drawing.Point(552, 192)
+        Me.BtnOk.Name = "BtnOk"
+        Me.BtnOk.TabIndex = 13
+        Me.BtnOk.Text = "Ok"
         '
-        'Button2
+        'BtnAnnulla
         '
-        Me.Button2.Location = New System.Drawing.Point(467, 192)
-        Me.Button2.Name = "Button2"
-        Me.Button2.TabIndex = 14
-        Me.Button2.Text = "Annulla"
+        Me.BtnAnnulla.Location = New System.Drawing.Point(467, 192)
+        Me.BtnAnnulla.Name = "BtnAnnulla"
+        Me.BtnAnnulla.TabIndex = 14
+        Me.BtnAnnulla.Text = "Annulla"
         '
         'TxtPathDownload
         '
@@ -180,8 +180,8 @@ Partial Class frmConfigurazione
         Me.Controls.Add(Me.Label5)
         Me.Controls.Add(Me.TxtPathDownload)
         Me.Controls.Add(Me.Label1)
-        Me.Controls.Add(Me.Button2)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.BtnAnnulla)
+        Me.Controls.Add(Me.BtnOk)
         Me.Controls.Add(Me.TxtInterval)
         Me.Controls.Add(Me.Label4)
         Me.Controls.Add(Me.TxtUrlServer)

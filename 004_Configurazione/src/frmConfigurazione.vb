@@ -6,7 +6,7 @@ Public Class frmConfigurazione
 
     Public CloseOnCancel As Boolean = True
 
-    Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub BtnAnnulla_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnAnnulla.Click
         If CloseOnCancel Then
             MsgBox("Parametri di configurazione errati." & vbCrLf & "Riavviare il programma per eseguire nuovamente la configurazione.", MsgBoxStyle.Information + MsgBoxStyle.OKOnly, "VelvirexAutoUpdate - Server")
             End
@@ -14,7 +14,7 @@ Public Class frmConfigurazione
         Me.Close()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub BtnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnOk.Click
         If Trim(TxtPathDownload.Text) = "" Then
             MsgBox("Directory errata!" & vbCrLf & "Impossibile salvare!", MsgBoxStyle.Information, "Configurazione")
             Exit Sub
