@@ -152,14 +152,12 @@ Public Class ClsFile
                         Try
                             Dim sCmd As New OdbcCommand
                             Dim sRsDBs As OdbcDataReader
-                            Dim sCmdDBs As String
                             Dim NomeServer As String = GetSetting("ValvoLin", "Percorsi", "NomeSERVER")
                             Dim Password As String = GetSetting("ValvoLin", "Percorsi", "PasswordDB")
                             sCon.ConnectionString = "Driver={SQL Server};Server=" & NomeServer & ";Database=Master;Persist Security Info=True;PWD=" & Password & ";UID=sa"
                             sCon.Open()
-                            sCmdDBs = "SELECT name FROM sysdatabases WHERE UPPER(name)<>'MASTER' AND UPPER(name)<>'MODEL' AND UPPER(name)<>'MSDB' AND UPPER(name)<>'NORTHWIND' AND UPPER(name)<>'PUBS' AND UPPER(name)<>'TEMPDB' ORDER BY NAME"
+                            sCmd.CommandText = "SELECT name FROM sysdatabases WHERE UPPER(name)<>'MASTER' AND UPPER(name)<>'MODEL' AND UPPER(name)<>'MSDB' AND UPPER(name)<>'NORTHWIND' AND UPPER(name)<>'PUBS' AND UPPER(name)<>'TEMPDB' ORDER BY NAME"
                             sCmd.Connection = sCon
-                            sCmd.CommandText = sCmdDBs
                             sRsDBs = sCmd.ExecuteReader
                             Do While sRsDBs.Read
                                 AggiornaDati(NomeServer, sRsDBs("Name"), Password, SourcePath)
@@ -205,41 +203,41 @@ Public Class ClsFile
 
             Case TipoFile.SelfUpdateClient
                 Try
-                    Dim PathUPDg As String
+                    Dim TargetDir As String
                     Dim Key As RegistryKey = CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel")
                     If IsNothing(Key) = False Then
                         Try
-                            PathUPDg = CType(Key.GetValue("TargetDirEvviVel", System.IO.Path.GetDirectoryName(Application.ExecutablePath)), String)
+                            TargetDir = Key.GetValue("TargetDirEvviVel", System.IO.Path.GetDirectoryName(Application.ExecutablePath))
                         Catch exrg As Exception
-                            PathUPDg = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
+                            TargetDir = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
                         End Try
                         Key.Close()
                     Else
-                        PathUPDg = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
+                        TargetDir = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
                         Try
                             CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\EvviVel").Close()
                             Dim myReg As RegistryKey = CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel", True)
-                            myReg.SetValue("TargetDirEvviVel", PathUPDg)
+                            myReg.SetValue("TargetDirEvviVel", TargetDir)
                             myReg.Close()
                         Catch exr As Exception
 
                         End Try
 
                     End If
-                    PathUPDg = Mb(PathUPDg)
+                    TargetDir = Mb(TargetDir)
                     Try
-                        Kill(PathUPDg & "EvviVelA.exe")
+                        Kill(TargetDir & "EvviVelA.exe")
                     Catch exk As Exception
 
                     End Try
-                    File.Copy(SourcePath, PathUPDg & "EvviVelA.exe")
+                    File.Copy(SourcePath, TargetDir & "EvviVelA.exe")
                     Try
-                        Kill(PathUPDg & "Temp.xml")
+                        Kill(TargetDir & "Temp.xml")
                     Catch ex As Exception
 
                     End Try
                     NewVersion.ValidaAggiornamento(ClsNextVersion.EnumEsito.Ok, False)
-                    Call Shell(IO.Path.GetFullPath(PathUPDg & "SelfClientUpdate.exe"), AppWinStyle.NormalFocus)
+                    Call Shell(IO.Path.GetFullPath(TargetDir & "SelfClientUpdate.exe"), AppWinStyle.NormalFocus)
                     End
 
                 Catch ex As Exception

@@ -115,29 +115,29 @@ Public Class ClsNextVersion
     Private Function TrovaNumeroProssimaVersione() As Long
         Dim Nodi As XmlNodeList
         Dim FileVersion As Long
-        Dim sV As New Xml.XmlDocument
+        Dim Doc As New Xml.XmlDocument
         Dim vVersione As Long = -1
         Dim LastNode As XmlNode
 
         Try
-            sV.Load(InfoSetup)
-            FileVersion = sV.SelectSingleNode("descendant::Versione[@Numero]").Attributes("Numero").Value
+            Doc.Load(InfoSetup)
+            FileVersion = Doc.SelectSingleNode("descendant::Versione[@Numero]").Attributes("Numero").Value
         Catch ex As Exception
             FileVersion = 0
         End Try
 
         Try
-            sV.Load(InfoDownload)
+            Doc.Load(InfoDownload)
 
-            Nodi = sV.SelectNodes("descendant::Gruppo[@Numero>" & FileVersion & " and @Stato=1]")
+            Nodi = Doc.SelectNodes("descendant::Gruppo[@Numero>" & FileVersion & " and @Stato=1]")
             LastNode = Nodi.Item(Nodi.Count - 1)
-            vVersione = CLng(LastNode.Attributes("Numero").Value)
+            vVersione = LastNode.Attributes("Numero").Value
 
         Catch ex As Exception
             vVersione = -1
         End Try
 
-        sV = Nothing
+        Doc = Nothing
         Nodi = Nothing
         LastNode = Nothing
         Return vVersione
@@ -155,56 +155,56 @@ Public Class ClsNextVersion
         End Try
     End Function
 
-    Sub ValidaAggiornamento(ByVal Esito As EnumEsito, Optional ByVal SalvaInfoSeup As Boolean = True)
+    Sub ValidaAggiornamento(ByVal Esito As EnumEsito, Optional ByVal SalvaInfoSetup As Boolean = True)
         If Version = -1 Then Exit Sub
-        Dim NewXHC As New Xml.XmlDocument
+        Dim DocVersioni As New Xml.XmlDocument
         Dim Attri As XmlAttribute
         Dim EL As XmlNode
         Dim NewEl As XmlNode
         Dim PathUp As String
 
-        If SalvaInfoSeup = False Then
-            PathUp = Mb(CType(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel").GetValue("TargetDirEvviVel", System.IO.Path.GetDirectoryName(Application.ExecutablePath)), String))
+        If SalvaInfoSetup = False Then
+            PathUp = Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\EvviVel").GetValue("TargetDirEvviVel", System.IO.Path.GetDirectoryName(Application.ExecutablePath)))
             Try
                 Kill(PathUp & "Temp.xml")
             Catch ex As Exception
 
             End Try
-            NewXHC.AppendChild(NewXHC.CreateElement("Versioni"))
-            NewXHC.Save(PathUp & "Temp.xml")
-            NewXHC.Load(PathUp & "Temp.xml")
+            DocVersioni.AppendChild(DocVersioni.CreateElement("Versioni"))
+            DocVersioni.Save(PathUp & "Temp.xml")
+            DocVersioni.Load(PathUp & "Temp.xml")
         Else
             Try
-                NewXHC.Load(InfoSetup)
+                DocVersioni.Load(InfoSetup)
             Catch ex As Exception
-                NewXHC.AppendChild(NewXHC.CreateElement("Versioni"))
-                NewXHC.Save(InfoSetup)
-                NewXHC.Load(InfoSetup)
+                DocVersioni.AppendChild(DocVersioni.CreateElement("Versioni"))
+                DocVersioni.Save(InfoSetup)
+                DocVersioni.Load(InfoSetup)
             End Try
         End If
         Try
-            NewEl = NewXHC.CreateNode(XmlNodeType.Element, "Versione", "")
-            Attri = NewXHC.CreateAttribute("Numero")
+            NewEl = DocVersioni.CreateNode(XmlNodeType.Element, "Versione", "")
+            Attri = DocVersioni.CreateAttribute("Numero")
             Attri.Value = Version
             NewEl.Attributes.Append(Attri)
 
-            EL = NewXHC.CreateNode(XmlNodeType.Element, "Data", "")
+            EL = DocVersioni.CreateNode(XmlNodeType.Element, "Data", "")
             EL.InnerText = Now.ToString()
             NewEl.AppendChild(EL)
-            EL = NewXHC.CreateNode(XmlNodeType.Element, "Descrizione", "")
+            EL = DocVersioni.CreateNode(XmlNodeType.Element, "Descrizione", "")
             EL.InnerText = GetDescription()
             NewEl.AppendChild(EL)
 
-            EL = NewXHC.CreateNode(XmlNodeType.Element, "Esito", "")
+            EL = DocVersioni.CreateNode(XmlNodeType.Element, "Esito", "")
             EL.InnerText = Esito
             NewEl.AppendChild(EL)
 
-            NewXHC.DocumentElement.InsertBefore(NewEl, NewXHC.DocumentElement.FirstChild)
-            If SalvaInfoSeup = False Then
-                NewXHC.Save(PathUp & "Temp.xml")
-                NewXHC = Nothing
+            DocVersioni.DocumentElement.InsertBefore(NewEl, DocVersioni.DocumentElement.FirstChild)
+            If SalvaInfoSetup = False Then
+                DocVersioni.Save(PathUp & "Temp.xml")
+                DocVersioni = Nothing
             Else
-                NewXHC.Save(InfoSetup)
+                DocVersioni.Save(InfoSetup)
             End If
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -18,21 +18,13 @@ Public Class Funzioni
     End Function
 
     Public Shared Function Fc(ByVal x As String) As String
-        Dim str As String
-
         ' Doubles single quotes for a SQL literal: O'Neil gives 'O''Neil'.
-        str = "'" & Replace(x, "'", "''") & "'"
-
-        Return str
+        Return "'" & Replace(x, "'", "''") & "'"
     End Function
 
     Public Shared Function Fd(ByVal x As Date) As String
-        Dim str As String
-
         ' Month first, unpadded: the 5th of March gives #3-5-yyyy#.
-        str = "#" & x.Month & "-" & x.Day & "-" & x.Year & "#"
-
-        Return str
+        Return "#" & x.Month & "-" & x.Day & "-" & x.Year & "#"
     End Function
 
     Public Shared Function Nn(ByVal x As Object) As String

@@ -55,9 +55,9 @@ Module ModuloAvvio
                         ' Kill failures are ignored and installation goes on.
                         Dim processesArr() As Process
                         processesArr = Process.GetProcessesByName("PrgWrapper")
-                        Dim newProcess As Process
-                        For Each newProcess In processesArr
-                            newProcess.Kill()
+                        Dim Processo As Process
+                        For Each Processo In processesArr
+                            Processo.Kill()
                         Next
                     Catch ex As Exception
 
@@ -104,15 +104,15 @@ Module ModuloAvvio
 
     ' Carica le cartelle per leggere e scrivere i file
     Private Sub LeggiPath()
-        PathDownload = Funzioni.Mb(CStr(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("CartellaAggiornamenti", "")))
-        PathValvoLin = Funzioni.Mb(CStr(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("TargetDir", Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\ValvoLin\")))
-        PathEvviVel = Funzioni.Mb(CStr(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("TargetDirEvviVel", Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\EvviVel\")))
+        PathDownload = Funzioni.Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("CartellaAggiornamenti", ""))
+        PathValvoLin = Funzioni.Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("TargetDir", Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\ValvoLin\"))
+        PathEvviVel = Funzioni.Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("TargetDirEvviVel", Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\EvviVel\"))
         PathSystem = Environment.SystemDirectory & "\"
-        PathReport = Funzioni.Mb(CStr(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("PathRPT", "")))
+        PathReport = Funzioni.Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("PathRPT", ""))
         ' Same value as PathDownload, plus "Log\InfoDownload.xml".
-        InfoDownload = Funzioni.Mb(CStr(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("CartellaAggiornamenti", ""))) & "Log\InfoDownload.xml"
+        InfoDownload = Funzioni.Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("CartellaAggiornamenti", "")) & "Log\InfoDownload.xml"
         ' Unlike PathValvoLin, no Program Files default.
-        InfoSetup = Funzioni.Mb(CStr(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("TargetDir", ""))) & "InfoSetup.xml"
+        InfoSetup = Funzioni.Mb(Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ValvoLin\Percorsi").GetValue("TargetDir", "")) & "InfoSetup.xml"
         ' An empty value fails Directory.Exists and opens the configuration form. PathEvviVel is
         ' not checked.
         If Not Directory.Exists(PathDownload) Or Not Directory.Exists(PathValvoLin) Or Not Directory.Exists(PathReport) Then

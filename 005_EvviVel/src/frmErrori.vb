@@ -24,7 +24,7 @@ Public Class frmErrori
             Str = Str & CStr(I + 1) & ") " & Errori(I) & vbCrLf & vbCrLf
         Next
 
-        Lbl.Text = "Si consiglia di ripetere l'aggiornamento in un secondo momento cliccando sul pulsante " & Chr(34) & "Esegui aggiornamento al successivo riavvio" & Chr(34) & ". Cliccando su " & Chr(34) & "Ignora" & Chr(34) & " non verrà piu' riproposto di eseguire l'installazione dell'aggiornamento n°" & Versione & " e quindi il sistema non verrà aggiornato."
+        Lbl.Text = "Si consiglia di ripetere l'aggiornamento in un secondo momento cliccando sul pulsante ""Esegui aggiornamento al successivo riavvio"". Cliccando su ""Ignora"" non verrà piu' riproposto di eseguire l'installazione dell'aggiornamento n°" & Versione & " e quindi il sistema non verrà aggiornato."
 
         Txt.Text = Str
 
