@@ -1,6 +1,6 @@
 Imports Configurazione
 
-''' <summary>Jobs D1-D3 of Configurazione. Ok and Annulla end in End, so those run the program itself.</summary>
+''' <summary>The jobs of Configurazione. Ok and Annulla end in End, so those run the program itself.</summary>
 Public Class FrmConfigurazioneTest
 
     Private Const Chiave As String = "Software\PriroRen\VelvirexServerUpdate"
@@ -38,7 +38,7 @@ Public Class FrmConfigurazioneTest
     End Function
 
     <Fact>
-    Public Sub D1_ApreConIValoriSalvatiOIPredefiniti()
+    Public Sub ApreConIValoriSalvatiOIPredefiniti()
         Using f As New frmConfigurazione
             Carica(f)
             Assert.Equal("http://updates.example/upload/auto65/", Campo(f, "TxtUrlDownload"))
@@ -70,7 +70,7 @@ Public Class FrmConfigurazioneTest
     End Function
 
     <Fact>
-    Public Sub D2_OkCreaLaCartellaESalvaConIntervalloMinimo()
+    Public Sub OkCreaLaCartellaESalvaConIntervalloMinimo()
         Salva(Cartella, 120000)
         Assert.True(Ok(20000))
         Assert.True(Directory.Exists(Path.Combine(Cartella, "Log")))
@@ -79,7 +79,7 @@ Public Class FrmConfigurazioneTest
     End Sub
 
     <Fact>
-    Public Sub D2_CartellaVuotaRifiutata()
+    Public Sub CartellaVuotaRifiutata()
         Salva("", 900000)
         Assert.False(Ok(3000))
         Assert.Equal("", Valore("DirAggiornamenti"))
@@ -87,7 +87,7 @@ Public Class FrmConfigurazioneTest
     End Sub
 
     <Fact>
-    Public Sub D3_AnnullaAvvisaEdEsce()
+    Public Sub AnnullaAvvisaEdEsce()
         Salva(Cartella, 900000)
         Dim p As Process = Avvia("Configurazione.exe")
         Try

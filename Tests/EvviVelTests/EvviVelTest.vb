@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs E1-E6, E8 and E10 of EvviVel, run as its own process (they end in End or wait for a person), on a
+''' EvviVel's jobs, run as its own process (they end in End or wait for a person), on a
 ''' download folder and settings made here; then the rules under them, through ClsNextVersion and ClsFile.
 ''' regsvr32 is the stand-in on PATH; a setup program, a COM .exe, regasm.exe and SelfClientUpdate.exe are
 ''' copies of it, so each run leaves its name and arguments in REGSVR32_LOG.
@@ -135,7 +135,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E1_SalvaControllaLeCartelle()
+    Public Sub SalvaControllaLeCartelle()
         Salva(Path.Combine(T, "manca"))
         Mostra("Tab Tab Tab Tab Return", "ValvoLin Update")
         Directory.CreateDirectory(Path.Combine(Dl, "NonUsare"))
@@ -150,7 +150,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E1_EsciEPulsantiDelleCartelle()
+    Public Sub EsciEPulsantiDelleCartelle()
         Salva(Vl, "")
         Mostra("Tab Tab space", "Browse For Folder")
         Mostra("Tab Tab Tab Tab Tab Tab space", "Browse For Folder")
@@ -160,7 +160,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E2_InstallaIGruppiDalPiuBasso()
+    Public Sub InstallaIGruppiDalPiuBasso()
         Dim d As String = Scarica(7, "a.txt", "b.txt", "c.txt", "r.rpt")
         File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(d, "setup.exe"))
         Scarica(8, "d.txt")
@@ -196,14 +196,14 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E3_MessaggioPoiEsito1()
+    Public Sub MessaggioPoiEsito1()
         Gruppi(Gruppo(2, Cf("Messaggio", Fl("msg.txt", "")), messaggio:=1))
         Esegui("ValvoLin - Messaggi automatici", "Tab Return")
         Assert.Equal("2:1", Storia())
     End Sub
 
     <Fact>
-    Public Sub E4_SoloFileDelServerEsito3SenzaFinestre()
+    Public Sub SoloFileDelServerEsito3SenzaFinestre()
         Gruppi(Gruppo(3, Cf("ServerUpdate", Fl("agg.exe", "")) & Cf("SelfUpdateServer", Fl("VelvirexServerUpdate.exe", ""))))
         Esegui()
         Assert.Equal("3:3", Storia())
@@ -211,7 +211,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E5_ErroriIgnoraProsegueRipetiLasciaInSospeso()
+    Public Sub ErroriIgnoraProsegueRipetiLasciaInSospeso()
         Scarica(4, "d.txt")
         Gruppi(Gruppo(5, Cf("ClientFiles", Fl("manca.txt"))), Gruppo(4, Cf("ClientFiles", Fl("d.txt"))), Gruppo(3, Cf("ClientFiles", Fl("manca.txt"))))
         Esegui(Agg, "Tab Return", "ValvoLin Update - Errori", "Tab Return", "ValvoLin Update", "Return",
@@ -228,7 +228,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E6_TecnoPhoneCallsBloccaLAggiornamento()
+    Public Sub TecnoPhoneCallsBloccaLAggiornamento()
         Scarica(4, "d.txt")
         Gruppi(Gruppo(4, Cf("ClientFiles", Fl("d.txt"))))
         Dim telefonate As Process = Processo("TecnoPhoneCalls")
@@ -243,7 +243,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E8_RegistraOcxExeEDllCrystalNet()
+    Public Sub RegistraOcxExeEDllCrystalNet()
         Dim d As String = Scarica(6, "x.ocx", "DllCrystalNet.dll", "DllCrystalNet.tlb")
         File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(d, "srv.exe"))
         File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(Vl, "regasm.exe"))
@@ -261,7 +261,7 @@ Public Class EvviVelTest
     End Sub
 
     <Fact>
-    Public Sub E10_AutoAggiornamentoLanciaSelfClientUpdate()
+    Public Sub AutoAggiornamentoLanciaSelfClientUpdate()
         Scarica(9, "EvviVel.exe")
         File.Copy(Path.Combine(Bin, "regsvr32.exe"), Path.Combine(Ev, "SelfClientUpdate.exe"))
         Gruppi(Gruppo(9, Cf("SelfUpdateClient", Fl("EvviVel.exe", ""))))

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job E7 of EvviVel: a group's Script.sql run on the SQL Server stand-in (stubs/SqlServer/setup, which must
+''' EvviVel's database job: a group's Script.sql run on the SQL Server stand-in (stubs/SqlServer/setup, which must
 ''' be running: SQLSERVER_PORT and SQLSERVER_PASSWORD as for the script), through ClsNextVersion and ClsFile
 ''' as ModuloAvvio.Main runs them.
 ''' </summary>
@@ -72,7 +72,7 @@ Public Class ScriptTest
     End Function
 
     <Fact>
-    Public Sub E7_ScriptSoloSuiDatabaseConVersioneDB()
+    Public Sub ScriptSoloSuiDatabaseConVersioneDB()
         Assert.Empty(Installa("CREATE TABLE Prova (n int)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Prova VALUES (42)" & vbCrLf & "GO" & vbCrLf))
         Assert.Equal(42, CInt(Valore(ConVersione, "SELECT n FROM Prova")))
         Assert.Equal(0, CInt(Valore(SenzaVersione, "SELECT COUNT(*) FROM SysObjects WHERE Name='Prova'")))
@@ -82,7 +82,7 @@ Public Class ScriptTest
     End Sub
 
     <Fact>
-    Public Sub E7_BatchInErroreOScriptMancanteElencati()
+    Public Sub BatchInErroreOScriptMancanteElencati()
         Dim errori As ArrayList = Installa("SELECT * FROM NonEsiste" & vbCrLf & "GO" & vbCrLf)
         Assert.Contains(errori.Cast(Of String), Function(e) e.StartsWith("Impossibile eseguire script database") And e.Contains("nonesiste"))
         Assert.True(Threading.Tasks.Task.Run(Sub() errori = Installa(Nothing)).Wait(30000))

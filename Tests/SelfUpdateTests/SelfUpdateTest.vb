@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs A1-A2 of SelfClientUpdate and C1 of SelfServerUpdate: each ends in End, so each runs the program itself.
+''' The jobs of SelfClientUpdate and SelfServerUpdate: each ends in End, so each runs the program itself.
 ''' </summary>
 Public Class SelfUpdateTest
 
@@ -12,7 +12,7 @@ Public Class SelfUpdateTest
         Directory.CreateDirectory(DirEvviVel)
     End Sub
 
-    ''' <summary>The EvviVel folder as E10 leaves it (Temp.xml of version 8) and a history up to version 7.</summary>
+    ''' <summary>The EvviVel folder as EvviVel's self-update leaves it (Temp.xml of version 8) and a history up to version 7.</summary>
     Private Sub PreparaClient()
         Using k As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\EvviVel")
             k.SetValue("TargetDirEvviVel", DirEvviVel)
@@ -36,7 +36,7 @@ Public Class SelfUpdateTest
     End Function
 
     <Fact>
-    Public Sub A1_AttendeEvviVelLoSostituisceERegistraLaVersione()
+    Public Sub AttendeEvviVelLoSostituisceERegistraLaVersione()
         PreparaClient()
         Dim vecchio As String = Path.Combine(DirEvviVel, "EvviVel.exe")
         File.Copy("/bin/sleep", vecchio)
@@ -91,7 +91,7 @@ Public Class SelfUpdateTest
     End Sub
 
     <Fact>
-    Public Sub A2_SenzaCopiaNuovaRipetiLasciaLaStoriaIgnoraRegistraErrore()
+    Public Sub SenzaCopiaNuovaRipetiLasciaLaStoriaIgnoraRegistraErrore()
         PreparaClient()
         File.WriteAllText(Path.Combine(DirEvviVel, "EvviVel.exe"), "vecchio")
         ' The focus starts in the error text: Tab reaches Ignora, Tab Tab the retry button.
@@ -113,7 +113,7 @@ Public Class SelfUpdateTest
     End Sub
 
     <Fact>
-    Public Sub C1_FermaIlServizioSostituisceLExeELoRiavvia()
+    Public Sub FermaIlServizioSostituisceLExeELoRiavvia()
         Dim dir As String = Path.Combine(Cartella, "Servizio")
         Dim exe As String = Path.Combine(dir, "VelvirexServerUpdate.exe")
         Directory.CreateDirectory(dir)

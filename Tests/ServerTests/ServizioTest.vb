@@ -1,9 +1,10 @@
 Imports CaldaDor
 
 ''' <summary>
-''' Jobs B1-B6 of the VelvirexServerUpdate service against the update server stand-in on 127.0.0.1, then the rules of
-''' Log\InfoDownload.xml that EvviVel reads. B1, B2, B5 go through Functions as the service joins it; B3 and B6
-''' end the service's process (NET STOP, End) and B4 would stall it, so those start the service with the NET stand-in.
+''' The jobs of the VelvirexServerUpdate service against the update server stand-in on 127.0.0.1, then the rules of
+''' Log\InfoDownload.xml that EvviVel reads. The start, the download run and a ServerUpdate program go through
+''' Functions as the service joins it; a refused VAT number and a self-update end the service's process (NET STOP,
+''' End) and a failed transfer would stall it, so those start the service with the NET stand-in.
 ''' </summary>
 Public Class ServizioTest
     Implements IDisposable
@@ -141,7 +142,7 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B1_AllAvvioAnnullaIJobRimastiETogliendoIlGruppoDalLog()
+    Public Sub AllAvvioAnnullaIJobRimastiETogliendoIlGruppoDalLog()
         Dim m As New BITS.Manager
         Dim rimasto As BITS.Job = m.CreateJob("ValvoLin_a.dll", "3")
         Dim altrui As BITS.Job = m.CreateJob("Altro", "")
@@ -159,7 +160,7 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B2_DueGruppiArrivanoRinominatiEIlServerLoSa()
+    Public Sub DueGruppiArrivanoRinominatiEIlServerLoSa()
         Pubblica(1, "Script.txt:1", "report.zip:2")
         Pubblica(2, "a.dll:1")
         Scarica()
@@ -175,7 +176,7 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B3_PartitaIvaRifiutataFermaIlServizio()
+    Public Sub PartitaIvaRifiutataFermaIlServizio()
         File.WriteAllText(Path.Combine(Dati, "PIva.txt"), "99999999999" & vbLf)
         Pubblica(1, "a.dll:1")
         Assert.True(ServizioFinito(30))
@@ -183,7 +184,7 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B4_UnTrasferimentoFallitoVaNelRegistroEventiEIlGruppoDopoArriva()
+    Public Sub UnTrasferimentoFallitoVaNelRegistroEventiEIlGruppoDopoArriva()
         Pubblica(1, "a.dll:1", "manca.dll:1")
         File.Delete(Path.Combine(Dati, "1", "manca.dll"))
         Pubblica(2, "b.dll:1")
@@ -196,7 +197,7 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B5_UnProgrammaServerUpdateVieneEseguitoEAtteso()
+    Public Sub UnProgrammaServerUpdateVieneEseguitoEAtteso()
         Pubblica(1, "agg.exe:7")
         ScriviProgramma(Path.Combine(Dati, "1", "agg.exe"), Path.Combine(Cartella, "eseguito"))
         Scarica()
@@ -204,7 +205,7 @@ Public Class ServizioTest
     End Sub
 
     <Fact>
-    Public Sub B6_SelfUpdateServerCopiatoEAvviatoSelfServerUpdate()
+    Public Sub SelfUpdateServerCopiatoEAvviatoSelfServerUpdate()
         Pubblica(1, "VelvirexServerUpdate.exe:4")
         ScriviProgramma(Path.Combine(Programmi, "SelfServerUpdate.exe"), Path.Combine(Cartella, "avviato"))
         Assert.True(ServizioFinito(30))
